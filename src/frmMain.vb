@@ -831,6 +831,11 @@ Proc_End:
         objinfDbNPGSQL.lngPort = CLng(pIn2Number(txtNpgSQLPort.Text.Trim))
 
         NPGConnection = pNPGDbConnection(objinfDbNPGSQL, mNpgConn, rstrList, True, strNpgsqlConnString)
+        If (NPGConnection = eRetCode.failed) Then
+            AddLog("PostgreSQL.に接続できませんでした. " & String.Join(" ", rstrList), True, True)
+            AddLog(objinfDbNPGSQL.strHostName & " : " & objinfDbNPGSQL.strDBname, False)
+            Exit Function
+        End If
 
         ' The saved DB list is filled from here with the connection string the helper produced.
         ' FormClosing saves that list, and AutoRunApp walks it.
@@ -1692,9 +1697,8 @@ Proc_End:
             End If
 
             npgCmd.CommandText = strSQL.Replace(vbCrLf, " ").Replace(vbTab, " ")
-            ' p_schema carries the schema exactly as typed, while the read loop filters on its
-            ' lower-case form.
-            npgCmd.Parameters.AddWithValue("p_schema", txtScheama.Text.Trim)
+            ' p_schema carries the same lower-case schema text that the read loop filters on.
+            npgCmd.Parameters.AddWithValue("p_schema", strScheamName)
             rdrNpgSQL = npgCmd.ExecuteReader(CommandBehavior.Default)
 
             If (rdrNpgSQL.HasRows) Then
