@@ -251,6 +251,7 @@ Module basCommNet4
             objLabel.BringToFront()
         End If
         objLabel.Refresh()
+        pDoevents()
     End Sub
 
     Public Sub pAddListBoxItem(ByVal strItem As String, ByVal objList As ListBox,
