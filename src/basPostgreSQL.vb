@@ -94,35 +94,41 @@ Module basPostgreSQL
         Dim strFile As String = pAdd_PathFileNet(pGetPathAppPathSetting(), pGetApp2RouteExecuteName() & "_DbList_PostgreSQL.ini")
         Dim objEnc As System.Text.Encoding = System.Text.Encoding.GetEncoding("Shift-JIS")
         Dim strlstLine As New List(Of String)
-        Dim strA() As String = Nothing
+        Dim strEntry As String = ""
 
         Try
             If (bolGet = eGetSave.eGet) Then
                 objList.Items.Clear()
                 If (File.Exists(strFile)) Then
                     For Each strBuf As String In File.ReadAllLines(strFile, objEnc)
-                        strA = strBuf.Split(vbTab)
-                        If (strA.Length <> 5) Then
-                            Continue For
+                        strEntry = ConvertDbListPassword(strBuf, AddressOf pBase64Decord)
+                        If (strEntry IsNot Nothing) Then
+                            objList.Items.Add(strEntry)
                         End If
-                        strA(pINT_NUM_PASSWORD) = pBase64Decord(strA(pINT_NUM_PASSWORD), "UTF-8")
-                        objList.Items.Add(String.Join(vbTab, strA))
                     Next
                 End If
             Else
                 For Each objItem As Object In objList.Items
-                    strA = objItem.ToString.Split(vbTab)
-                    If (strA.Length <> 5) Then
-                        Continue For
+                    strEntry = ConvertDbListPassword(objItem.ToString, AddressOf pBase64Encord)
+                    If (strEntry IsNot Nothing) Then
+                        strlstLine.Add(strEntry)
                     End If
-                    strA(pINT_NUM_PASSWORD) = pBase64Encord(strA(pINT_NUM_PASSWORD), "UTF-8")
-                    strlstLine.Add(String.Join(vbTab, strA))
                 Next
                 File.WriteAllLines(strFile, strlstLine, objEnc)
             End If
         Catch ex As Exception
         End Try
     End Sub
+
+    Private Function ConvertDbListPassword(ByVal strEntry As String, ByVal fncConvert As Func(Of String, String, String)) As String
+        '-- DBリスト1項目のパスワードだけを変換 (項目数が違う場合は Nothing).
+        Dim strA() As String = strEntry.Split(vbTab)
+        If (strA.Length <> 5) Then
+            Return Nothing
+        End If
+        strA(pINT_NUM_PASSWORD) = fncConvert(strA(pINT_NUM_PASSWORD), "UTF-8")
+        Return String.Join(vbTab, strA)
+    End Function
 
     Public Sub pGetDbListBoxSelect(ByVal objList As ListBox,
                                    ByVal txtHostName As TextBox,
