@@ -335,6 +335,7 @@ Proc_End:
             Dim objBrush As Brush = Nothing
             '-- e.ForeColor で取得できる色を使って描画するブラシを作成する
             objBrush = New SolidBrush(lstLog.ForeColor)
+            Dim objForeBrush As Brush = objBrush
 
             '-- 背景を描画する
             e.DrawBackground()
@@ -383,6 +384,8 @@ Proc_End:
 
             '-- フォーカスを示す点線の四角形を描画する
             e.DrawFocusRectangle()
+            '-- 作成したブラシを破棄 (Brushes.* は共有なので破棄しない).
+            objForeBrush.Dispose()
 
         Catch ex As Exception
 
@@ -1720,7 +1723,7 @@ Proc_End:
                 End If
 
                 '-- 対象スキーマ以外は除外する.
-                If (objData.strSchemaName <> strScheamName) Then
+                If (objData.strSchemaName.ToLower <> strScheamName) Then
                 Else
                     Select Case objData.strObjectType.ToUpper
                         ' TABLE, SCHEMA and INDEX rows come back from the query but stop here.
@@ -1837,12 +1840,14 @@ Proc_End:
                         ' pg_get_viewdef. Materialized views below get the body only.
                         strHead = "CREATE VIEW " & rinfOne.strSchemaName & "." & rinfOne.strObjectName & vbCrLf
                         strHead = strHead & " AS " & vbCrLf
-                        strSQL = "Select pg_get_viewdef(@p_object::regclass, true)"
-                        npgCmd.Parameters.AddWithValue("p_object", rinfOne.strSchemaName & "." & rinfOne.strObjectName)
+                        strSQL = "Select pg_get_viewdef(format('%I.%I', @p_schema, @p_name)::regclass, true)"
+                        npgCmd.Parameters.AddWithValue("p_schema", rinfOne.strSchemaName)
+                        npgCmd.Parameters.AddWithValue("p_name", rinfOne.strObjectName)
 
                     Case "MATERIALIZED VIEW"
-                        strSQL = "SELECT pg_get_viewdef(@p_object::regclass, true)"
-                        npgCmd.Parameters.AddWithValue("p_object", rinfOne.strSchemaName & "." & rinfOne.strObjectName)
+                        strSQL = "SELECT pg_get_viewdef(format('%I.%I', @p_schema, @p_name)::regclass, true)"
+                        npgCmd.Parameters.AddWithValue("p_schema", rinfOne.strSchemaName)
+                        npgCmd.Parameters.AddWithValue("p_name", rinfOne.strObjectName)
 
                     Case "INDEX"
                     Case "SEQUENCE"
@@ -1873,9 +1878,10 @@ Proc_End:
                         npgCmd.Parameters.AddWithValue("p_name", rinfOne.strObjectName)
                         npgCmd.Parameters.AddWithValue("p_schema", rinfOne.strSchemaName)
                     Case "TRIGGER"
-                        ' Triggers are looked up by name only, with no schema or table condition.
-                        strSQL = "SELECT pg_get_triggerdef(t.oid, true) FROM pg_trigger t WHERE t.tgname = @p_name"
+                        ' Triggers are looked up by name within the schema of their table.
+                        strSQL = "SELECT pg_get_triggerdef(t.oid, true) FROM pg_trigger t JOIN pg_class c ON c.oid = t.tgrelid JOIN pg_namespace n ON n.oid = c.relnamespace WHERE t.tgname = @p_name AND n.nspname = @p_schema"
                         npgCmd.Parameters.AddWithValue("p_name", rinfOne.strObjectName)
+                        npgCmd.Parameters.AddWithValue("p_schema", rinfOne.strSchemaName)
                     Case "SCHEMA"
                     Case Else
                 End Select
