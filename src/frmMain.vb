@@ -514,7 +514,7 @@ Proc_End:
         Dim strNpgDbName As String = ""
         Dim strNpgUserName As String = ""
         Dim strNpgPassword As String = ""
-        Dim dblNpgPort As String = ""
+        Dim dblNpgPort As Double = 0
 
         ' The result starts as ok; any message set below turns it into failed.
         NPGChkInput = eRetCode.ok
