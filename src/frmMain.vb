@@ -340,16 +340,16 @@ Proc_End:
             '-- 背景を描画する
             e.DrawBackground()
 
-            Dim itemText As String = CType(lstLog.Items(e.Index), String)
+            Dim strItemText As String = CType(lstLog.Items(e.Index), String)
             ' Selected lines, and lines without a marker, keep the list's fore colour on the
             ' default background. The markers must match AddLog's "[ERROR] : " and the "[INFO]  :
             ' " with two spaces used elsewhere.
             If (
-                (itemText.IndexOf("[ERROR] : ") = -1 And
-                itemText.IndexOf("[INFO]  : ") = -1) Or
+                (strItemText.IndexOf("[ERROR] : ") = -1 And
+                strItemText.IndexOf("[INFO]  : ") = -1) Or
                 (e.State And DrawItemState.Selected) = DrawItemState.Selected
                 ) Then
-            ElseIf (itemText.IndexOf("[INFO]  : ") > -1) Then
+            ElseIf (strItemText.IndexOf("[INFO]  : ") > -1) Then
                 ' INFO lines are drawn yellow on blue.
                 objBrush = Brushes.Yellow
                 e.Graphics.FillRectangle(Brushes.Blue, New RectangleF(
@@ -371,7 +371,7 @@ Proc_End:
 
             '-- e.Graphics.DrawString(選択したブラシの色で描かれます)
             e.Graphics.DrawString(
-                CType(lstLog.Items(e.Index), String),
+                strItemText,
                 e.Font,
                 objBrush,
                 New RectangleF(
