@@ -1718,10 +1718,6 @@ Proc_End:
                 objData.strSchemaName = rdrNpgSQL.GetString(1) ' schema
                 objData.strObjectName = rdrNpgSQL.GetString(2) ' name
 
-                If (objData.strObjectType = "FDW_SERVER") Then
-                    objData.strObjectType = rdrNpgSQL.GetString(0) ' type
-                End If
-
                 '-- 対象スキーマ以外は除外する.
                 If (objData.strSchemaName.ToLower <> strScheamName) Then
                 Else
