@@ -1455,12 +1455,12 @@ Proc_End:
                 Call AddLog(" 再構築対象の、FDW.オブジェクトはありませんでした.", False)
             Else
                 '-- サーバー数を取得.
-                Dim lstHostName = rinfObj.Where(Function(x) Not String.IsNullOrEmpty(x.strHostName) AndAlso Not String.IsNullOrEmpty(x.strSchemaName)).GroupBy(Function(x) New With {Key .Host = x.strHostName.Trim.ToLowerInvariant, Key .Schema = x.strSchemaName.Trim.ToLowerInvariant}).Select(Function(g) g.Key).ToList
+                Dim objlstServerSchema = rinfObj.Where(Function(x) Not String.IsNullOrEmpty(x.strHostName) AndAlso Not String.IsNullOrEmpty(x.strSchemaName)).GroupBy(Function(x) New With {Key .Host = x.strHostName.Trim.ToLowerInvariant, Key .Schema = x.strSchemaName.Trim.ToLowerInvariant}).Select(Function(g) g.Key).ToList
 
                 AddLog("", False)
-                AddLog(" SEVER / SCHEMA  : " & lstHostName.Count.ToString & " 件ありました. ", False)
+                AddLog(" SEVER / SCHEMA  : " & objlstServerSchema.Count.ToString & " 件ありました. ", False)
 
-                For Each objC In lstHostName
+                For Each objC In objlstServerSchema
                     strBuf = objC.Host & " - " & objC.Schema
                     AddLog(mSPACE02 & " SEVER / SCHEMA  : " & strBuf, False)
                 Next
@@ -1526,7 +1526,7 @@ Proc_End:
 
         Dim strHostName As String = txtNpgSQLHostName.Text
         Dim strDBname As String = txtNpgSQLDbName.Text
-        Dim strScheamName As String = txtScheama.Text.ToLower
+        Dim strSchemaName As String = txtScheama.Text.ToLower
 
         '-- オブジェクト名リストボックスの分割用.
         Dim strLstObjectSplit() As String = Nothing
@@ -1701,7 +1701,7 @@ Proc_End:
 
             npgCmd.CommandText = strSQL.Replace(vbCrLf, " ").Replace(vbTab, " ")
             ' p_schema carries the same lower-case schema text that the read loop filters on.
-            npgCmd.Parameters.AddWithValue("p_schema", strScheamName)
+            npgCmd.Parameters.AddWithValue("p_schema", strSchemaName)
             rdrNpgSQL = npgCmd.ExecuteReader(CommandBehavior.Default)
 
             If (rdrNpgSQL.HasRows) Then
@@ -1719,7 +1719,7 @@ Proc_End:
                 objData.strObjectName = rdrNpgSQL.GetString(2) ' name
 
                 '-- 対象スキーマ以外は除外する.
-                If (objData.strSchemaName.ToLower <> strScheamName) Then
+                If (objData.strSchemaName.ToLower <> strSchemaName) Then
                 Else
                     Select Case objData.strObjectType.ToUpper
                         ' TABLE, SCHEMA and INDEX rows come back from the query but stop here.
@@ -1996,7 +1996,7 @@ Proc_End:
 
         ' Deletes dated folders under ddl that are older than the limit below. Every failure is
         ' swallowed.
-        Dim strBuf As String() = Nothing
+        Dim strFolders As String() = Nothing
         ' The limit is today minus 32 days as a yyyyMMdd number. Folder names are compared as
         ' numbers, so a folder dated 33 days ago is smaller and is deleted. A folder dated exactly
         ' 32 days ago equals the limit and stays.
@@ -2036,11 +2036,11 @@ Proc_End:
         AddLog("フォルダー削除処理を実施.", False)
         Try
             '-- 最上位のフォルダー一覧を取得します.
-            strBuf = System.IO.Directory.GetDirectories(strPath, "*.*", System.IO.SearchOption.TopDirectoryOnly)
+            strFolders = System.IO.Directory.GetDirectories(strPath, "*.*", System.IO.SearchOption.TopDirectoryOnly)
 
-            For ii = 0 To strBuf.Length - 1
+            For ii = 0 To strFolders.Length - 1
                 '-- フォルダー名　を取得 ex. 20180401.
-                strFolderName = pGetFilePathName2FileNameNet(strBuf(ii))
+                strFolderName = pGetFilePathName2FileNameNet(strFolders(ii))
 
                 '-- フォルダー名が数値でない場合は無視.
                 If (pIsNumeric(strFolderName) = False) Then
@@ -2050,7 +2050,7 @@ Proc_End:
                 '-- 削除期限より古い場合.
                 If (dblDeleteLimit > pIn2Number(strFolderName)) Then
                     '-- 削除する.
-                    pFolderDelete(strBuf(ii))
+                    pFolderDelete(strFolders(ii))
                     AddLog(strFolderName & " のフォルダーを削除しました.", False)
                 End If
             Next
