@@ -583,7 +583,6 @@ Proc_End:
 
         Dim strKey As String
         Dim strValue As String = ""
-        Dim strSetData As String = ""
         Dim dblSetData As Double = 0
 
         Dim bolSetData As Boolean = False
@@ -699,7 +698,6 @@ Proc_End:
 
         Dim strKey As String
         Dim strValue As String = ""
-        Dim strSetData As String = ""
         Dim dblSetData As Double = 0
 
         Dim bolSetData As Boolean = False
