@@ -1,4 +1,4 @@
-''' <summary>J2 connect, J3 disconnect, J5 saved DB list, against the sample database.</summary>
+''' <summary>Connect, disconnect and the saved DB list, against the sample database.</summary>
 Public Class ConnectTests
     Inherits AppFolderTest
 

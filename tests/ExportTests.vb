@@ -1,6 +1,6 @@
 Imports System.Text.RegularExpressions
 
-''' <summary>J6 export, J7 cleanup, J8 open folder, J9 unattended run, J12 debug switch.</summary>
+''' <summary>Export, old-folder cleanup, open folder, unattended run and debug switch.</summary>
 Public Class ExportTests
     Inherits AppFolderTest
 

@@ -1,4 +1,4 @@
-''' <summary>J1 start, J4 clear, J10 close, J11 log colours.</summary>
+''' <summary>Start, clear, close and the log list's colours.</summary>
 Public Class StartTests
     Inherits AppFolderTest
 
