@@ -818,7 +818,7 @@ Proc_End:
         Dim strMsg As String = ""
         '-- 接続情報.
         Dim objinfDbNPGSQL As New pinfDbSetting
-        Dim strNpgsqlConnString As String = ""
+        Dim strDbListEntry As String = ""
         Dim rstrList As New List(Of String)
 
         NPGConnection = eRetCode.failed
@@ -831,16 +831,16 @@ Proc_End:
         objinfDbNPGSQL.strPassword = pIn2String(txtNpgSQLPassword.Text.Trim, False, "", False)
         objinfDbNPGSQL.lngPort = CLng(pIn2Number(txtNpgSQLPort.Text.Trim))
 
-        NPGConnection = pNPGDbConnection(objinfDbNPGSQL, mNpgConn, rstrList, True, strNpgsqlConnString)
+        NPGConnection = pNPGDbConnection(objinfDbNPGSQL, mNpgConn, rstrList, True, strDbListEntry)
         If (NPGConnection = eRetCode.failed) Then
             AddLog("PostgreSQL.に接続できませんでした. " & String.Join(" ", rstrList), True, True)
             AddLog(objinfDbNPGSQL.strHostName & " : " & objinfDbNPGSQL.strDBname, False)
             Exit Function
         End If
 
-        ' The saved DB list is filled from here with the connection string the helper produced.
+        ' The saved DB list is filled from here with the DB-list entry the helper produced.
         ' FormClosing saves that list, and AutoRunApp walks it.
-        pAddListBoxItem(strNpgsqlConnString, lstDbList, True, False, True, False, False, False, True)
+        pAddListBoxItem(strDbListEntry, lstDbList, True, False, True, False, False, False, True)
 
         AddLog("PostgreSQL.に接続しました.", True)
         AddLog(objinfDbNPGSQL.strHostName & " : " & objinfDbNPGSQL.strDBname, False)
@@ -1391,8 +1391,8 @@ Proc_End:
                     objinfDbNPGSQL.strPassword = objMFDWsv.strPassword
                     objinfDbNPGSQL.strDBname = objMFDWsv.strDbName
 
-                    Dim strNpgsqlConnString As String = ""
-                    pRetVal = pNPGDbConnection(objinfDbNPGSQL, objNpgDB, rstrList, True, strNpgsqlConnString)
+                    Dim strDbListEntry As String = ""
+                    pRetVal = pNPGDbConnection(objinfDbNPGSQL, objNpgDB, rstrList, True, strDbListEntry)
                     If (pRetVal = eRetCode.failed) Then
 
                         pAddListBoxItem("[ERROR] :  FDW Server Connect : " & objMFDWsv.strServer, lstLog, False, False, True, False, False, False, True)
